@@ -9,14 +9,14 @@ Public Class Lista
     Private myLarguraDaJanela As Integer
     Private myRecord As Record
     Private myTitulo As String
-    Private oFrm As FrmLista
+    Private oFrm As FrmListas
 
     Property Grelha() As GridGroupingControl
         Get
-            Return oFrm.ListaGrid
+            Return oFrm.Grelha
         End Get
         Set(ByVal Value As GridGroupingControl)
-            oFrm.ListaGrid = Value
+            oFrm.Grelha = Value
         End Set
     End Property
     WriteOnly Property LarguraDaJanela() As Integer
@@ -43,20 +43,20 @@ Public Class Lista
     ''' </summary>
     Function Lista_Mostra() As Record
         oFrm.ShowDialog()
-        myRecord = oFrm.ListaGrid.Table.CurrentRecord
+        myRecord = oFrm.Grelha.Table.CurrentRecord
         oFrm = Nothing
         Return myRecord
     End Function
 
 
     Function Lista_Prepara(ByVal oDataTable As DataTable) As Boolean
-        oFrm = New FrmLista
+        oFrm = New FrmListas
         oFrm.Text = myTitulo
         ' Zero or a negative width keeps the form's own width.
         If myLarguraDaJanela > 0 Then
             oFrm.Width = myLarguraDaJanela
         End If
-        oFrm.ListaGrid.DataSource = oDataTable
+        oFrm.Grelha.DataSource = oDataTable
         oFrm.Lista_Act()
         Return True
     End Function

@@ -15,6 +15,17 @@ Public Class FrmListas
     Public AgSelecionada As String = String.Empty
     Public ContaSelecionada As String = String.Empty
 
+    ''' <summary>
+    ''' Called by Lista once the list is bound: the list is read-only and the grid takes the width
+    ''' that Lista gave the window.
+    ''' </summary>
+    Public Sub Lista_Act()
+        Grelha.TableDescriptor.AllowEdit = False
+        Grelha.TableDescriptor.AllowNew = False
+        Grelha.TableDescriptor.AllowRemove = False
+        Grelha.Width = ClientSize.Width
+    End Sub
+
     Private Sub FrmListas_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Limpar()
     End Sub
