@@ -160,4 +160,100 @@ Public Class SepaTests
             oCaso.Item1.Text = ""
         Next
     End Sub
+
+    <Fact>
+    Public Sub J5_ConfirmarInsereAlteraEApaga()
+        Abre()
+        Guarda(dData, "001", 100D)
+        Guarda(dData, "002", 50D)
+        Carrega(dData)
+        oJanela.Grelha.TableControl.CurrentCell.MoveTo(1, 1)
+        oJanela.Grelha.TableControl.PerformKeyDown(Keys.Delete)
+        Escreve(1, 3, "75")
+        Escreve(2, 1, "003")
+        Escreve(2, 3, "30")
+        oJanela.Bt_Conf.PerformClick()
+        Assert.False(oJanela.Grelha.Visible)
+        Dim dt As DataTable = Consulta("SELECT CodFunc, Montante, NIBEmpresa FROM isi_SEPA_Preparar WHERE DataPrep = CONVERT(DateTime, '2026-12-10', 102) ORDER BY CodFunc")
+        Assert.Equal({"002:75", "003:30"}, dt.Rows.Cast(Of DataRow).Select(Function(r) r(0) & ":" & CDec(r(1)).ToString("0.##")))
+        Assert.Equal("000200100000000000202", dt.Rows(1)(2))
+    End Sub
+
+    <Fact>
+    Public Sub J6_CopiaParaOutraData()
+        Abre()
+        Assert.Contains("Não é possível proceder à cópia!" & vbNewLine & "Deve carregar uma Preparação já existente.", ComDialogos(Sub() oJanela.Bt_Copia.PerformClick()))
+        Guarda(dData, "001", 100D)
+        Guarda(dData, "003", 30D)
+        Carrega(dData)
+        oJanela.Bt_Copia.PerformClick()
+        Assert.True(oJanela.dtp_Copia.Visible)
+        oJanela.dtp_Copia.Value = dData.AddDays(7)
+        oJanela.Bt_Copiar.PerformClick()
+        Assert.Equal(dData.AddDays(7), oJanela.dtp_DataPr.Value.Date)
+        Assert.Equal(2, oJanela.Grelha.Table.Records.Count)
+        Assert.Equal(130D, CDec(Consulta("SELECT SUM(Montante) FROM isi_SEPA_Preparar WHERE DataPrep = CONVERT(DateTime, '2026-12-17', 102)").Rows(0)(0)))
+        Assert.Equal(4, Consulta("SELECT Id FROM isi_SEPA_Preparar").Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub J7_GerarEscreveUmFicheiroPorContaCarimbaAsLinhasEMostraORelatorio()
+        Dim sPasta As String = IO.Path.Combine(oServidor.Pasta, "sepa")
+        IO.Directory.CreateDirectory(sPasta)
+        Abre()
+        Guarda(dData, "001", 100.5D)
+        Guarda(dData, "002", 50D)
+        Guarda(dData, "003", 30D)
+        Carrega(dData)
+        Assert.Equal({"Deve preencher a Pasta!"}, ComDialogos(Sub() oJanela.BtGerar.PerformClick()))
+        Assert.Empty(IO.Directory.GetFiles(sPasta))
+        oJanela.Tb_Folder.Text = sPasta & "\"
+        Dim iPaginas As Integer
+        Dim lVistos As List(Of String) = ComDialogos(Sub() oJanela.BtGerar.PerformClick(),
+            Sub(f As Form)
+                Dim oDoc = CType(f, PrintPreviewDialog).Document
+                Dim oControlador As New Drawing.Printing.PreviewPrintController
+                oDoc.PrintController = oControlador
+                oDoc.Print()
+                iPaginas = oControlador.GetPreviewPageInfo().Length
+                f.Close()
+            End Sub)
+        Assert.Equal({"Geração Sepa concluída!"}, lVistos)
+        Assert.Equal(1, iPaginas)
+        Assert.False(oJanela.Grelha.Visible)
+        Dim sFicheiros() As String = IO.Directory.GetFiles(sPasta).OrderBy(Function(f) f).ToArray
+        Assert.Equal(2, sFicheiros.Length)
+        Dim ns As XNamespace = "urn:iso:std:iso:20022:tech:xsd:pain.001.001.03"
+        Dim oXml As XDocument = XDocument.Load(sFicheiros(0))
+        Assert.Equal("2", oXml.Descendants(ns + "NbOfTxs").First.Value)
+        Assert.Equal("150.5", oXml.Descendants(ns + "CtrlSum").First.Value)
+        Assert.Equal("PT50000100010000000000101", oXml.Descendants(ns + "DbtrAcct").First.Value.Replace("EUR", ""))
+        Assert.Equal({"Ana Conceicao", "Joao Simoes"}, oXml.Descendants(ns + "Cdtr").Select(Function(c) c.Element(ns + "Nm").Value))
+        Assert.Equal("Empresa Exemplo, Lda", oXml.Descendants(ns + "Dbtr").First.Element(ns + "Nm").Value)
+        Assert.Equal("30", XDocument.Load(sFicheiros(1)).Descendants(ns + "CtrlSum").First.Value)
+        Dim dt As DataTable = Consulta("SELECT CodFunc, SepaFx FROM isi_SEPA_Preparar ORDER BY CodFunc")
+        Assert.Equal(IO.Path.GetFileName(sFicheiros(0)), IO.Path.GetFileName(dt.Rows(1)(1).ToString.Replace("\", "/")))
+        Assert.Equal(IO.Path.GetFileName(sFicheiros(1)), IO.Path.GetFileName(dt.Rows(2)(1).ToString.Replace("\", "/")))
+    End Sub
+
+    <Fact>
+    Public Sub J8_CancelarLimpaESairFecha()
+        Abre()
+        Carrega(dData)
+        oJanela.Tb_Folder.Text = "/tmp\"
+        oJanela.Bt_cancelar.PerformClick()
+        Assert.False(oJanela.Grelha.Visible Or oJanela.Bt_Conf.Enabled Or oJanela.BtGerar.Enabled)
+        Assert.Equal(Today, oJanela.dtp_DataPr.Value.Date)
+        Assert.Equal("", oJanela.Tb_Folder.Text)
+        oJanela.Bt_sair.PerformClick()
+        Assert.False(oJanela.Visible)
+    End Sub
+
+    <Fact>
+    Public Sub J9_ListaDeFuncionariosDevolveOEscolhido()
+        Abre()
+        Dim sCodigo As String = ""
+        ComDialogos(Sub() sCodigo = New Cl_Listas().Funcionarios(), Escolhe(3))
+        Assert.Equal("003", sCodigo)
+    End Sub
 End Class
