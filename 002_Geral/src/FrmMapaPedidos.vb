@@ -125,7 +125,7 @@ Public Class FrmMapaPedidos
 
                 ' The "_1" suffix gives the second half its own label, box and button names, so
                 ' its lookup button fills the second box.
-                CriarLabel(sTitulo & "_1", " até ", 1)
+                CriarLabel(sTitulo & "_1", "  até ", 1)
                 CriarTXT(sTitulo & "_1", "", 1, sTexto1)
                 If sLista1 <> "" Then CriarBotao(sTitulo & "_1", 1, sLista1)
 

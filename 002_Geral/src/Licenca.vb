@@ -5,7 +5,11 @@ Imports System.Management
 ''' left in Mensagem.
 ''' </summary>
 Public Class Licenca
-    Private Const Lig As String = "Data Source=203.0.113.10;Initial Catalog=isiLic;Persist Security Info=True;User ID=<user>;Password=<password>"
+    Private Const LigPadrao As String = "Data Source=203.0.113.10;Initial Catalog=isiLic;Persist Security Info=True;User ID=<user>;Password=<password>"
+    ''' <summary>
+    ''' The licence database: the environment variable ISI_LICENCA_LIGACAO when set, else LigPadrao.
+    ''' </summary>
+    Private ReadOnly Lig As String = If(Environment.GetEnvironmentVariable("ISI_LICENCA_LIGACAO"), LigPadrao)
     Private myCodigoAplicacao As Integer
     Private myMensagem As String = String.Empty
     Private mySenha As String = String.Empty

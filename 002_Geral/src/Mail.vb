@@ -98,6 +98,7 @@ Public Class Mail
             If sPara.Trim > "" Then mailMessage.To.Add(sPara.ToString)
             If sCC.Trim > "" Then mailMessage.CC.Add(sCC.ToString)
             If sBcc.Trim > "" Then mailMessage.Bcc.Add(sBcc.ToString)
+            If eBcc.Trim > "" Then mailMessage.Bcc.Add(eBcc)
             mailMessage.Subject = sAssunto.ToString
             mailMessage.IsBodyHtml = bHtml
             mailMessage.Body = sMensagem.ToString

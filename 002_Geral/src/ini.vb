@@ -32,7 +32,11 @@ Public Class ini
                 lLinhas.Add("[" & sSeccao & "]")
                 lLinhas.Add(sChave & "=" & sValor)
             Else
-                lLinhas.Insert(iSeccao + 1, sChave & "=" & sValor)
+                Dim iFim As Integer = iSeccao + 1
+                Do While iFim < lLinhas.Count AndAlso Not lLinhas(iFim).Trim.StartsWith("[")
+                    iFim += 1
+                Loop
+                lLinhas.Insert(iFim, sChave & "=" & sValor)
             End If
         End If
         IO.File.WriteAllLines(FicheiroIni, lLinhas)
