@@ -188,11 +188,6 @@ Namespace Syncfusion.Windows.Forms.Grid.Grouping
             If Not IsDisposed AndAlso Visible Then MyBase.OnMouseDown(e)
         End Sub
 
-        ''' <summary>Sends a mouse press at (x, y) through the same path as a real one (test hook).</summary>
-        Public Sub PerformMouseDown(button As MouseButtons, x As Integer, y As Integer)
-            OnMouseDown(New MouseEventArgs(button, 1, x, y, 0))
-        End Sub
-
         ''' <summary>Sends a key press through the same handling as a real one (test hook). While a cell
         ''' is edited only Enter, Tab and Escape act (type with Renderer.ControlText).</summary>
         Public Sub PerformKeyDown(keyData As Keys)
