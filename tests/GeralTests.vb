@@ -35,15 +35,18 @@ Public Class GeralTests
             Dim oIni As New ini With {.FicheiroIni = sIni}
             Assert.Equal({"127.0.0.1", CStr(iPorta), "0", "1", "ana", "ana@exemplo.pt", "arquivo@exemplo.pt"}, {"Servidor", "Porta", "ssl", "Autenticacao", "Utilizador", "De", "Bcc"}.Select(Function(k) oIni.Ler("eMail", k)))
             Assert.Equal("segredo", New Base().Desencripta(oIni.Ler("eMail", "Password")))
-            ' Opened again, the window shows what was saved.
+            ' Opened again, the window shows what was saved; Autenticação is then unticked, the window's default, for the send.
             Assert.Empty(ComDialogos(AddressOf oMail.Configurar,
                         Sub(f As Form)
                             Assert.Equal("segredo", f.Controls("tb_Password").Text)
                             Assert.True(CType(f.Controls("cb_Autenticacao"), CheckBox).Checked)
-                            CType(f.Controls("bt_Cancelar"), Button).PerformClick()
+                            CType(f.Controls("cb_Autenticacao"), CheckBox).Checked = False
+                            CType(f.Controls("bt_Gravar"), Button).PerformClick()
                         End Sub))
 
-            Assert.True(oMail.Enviar("para@exemplo.pt", "", "copia@exemplo.pt", "Assunto G4", "Corpo G4", False))
+            Dim bEnviado As Boolean
+            Assert.Empty(ComDialogos(Sub() bEnviado = oMail.Enviar("para@exemplo.pt", "", "copia@exemplo.pt", "Assunto G4", "Corpo G4", False)))
+            Assert.True(bEnviado)
             Assert.Equal({"Ler configurações", "Ligar ao servidor", "Compor Mensagem", "Enviar mensagem"}, lPassos)
         Finally
             oSmtp.Kill()

@@ -76,6 +76,21 @@ Public Class SepaTests
                End Sub
     End Function
 
+    ''' <summary>Runs acao inside Application.Run, as the program does, and ends that loop half a second later.</summary>
+    Private Sub NoCicloDoPrograma(ByVal acao As Action)
+        Using oTimer As New Timer With {.Interval = 100}
+            AddHandler oTimer.Tick, Sub()
+                                        oTimer.Stop()
+                                        If oTimer.Interval = 500 Then Application.ExitThread() : Exit Sub
+                                        acao()
+                                        oTimer.Interval = 500
+                                        oTimer.Start()
+                                    End Sub
+            oTimer.Start()
+            Application.Run()
+        End Using
+    End Sub
+
     Private Function Valor(ByVal iRegisto As Integer, ByVal sCampo As String) As String
         Return oJanela.Grelha.Table.Records(iRegisto).GetValue(sCampo).ToString
     End Function
@@ -104,8 +119,12 @@ Public Class SepaTests
         Assert.Equal(2, oJanela.Grelha.Table.Records.Count)
         Assert.Equal("Ana Conceição", Valor(0, "Nome"))
         Assert.Equal("Total: 150,50", oJanela.Grelha.Controls("SummaryRow").Text)
-        ComDialogos(Sub() oJanela.Bt_Data.PerformClick(), Escolhe(1))
+        ' Picked inside the program's message loop, as a user picks: the Tab that Bt_Data_Click
+        ' sends has to reach the window, whose date picker then loads the picked date.
+        NoCicloDoPrograma(Sub() ComDialogos(Sub() oJanela.Bt_Data.PerformClick(), Escolhe(1)))
         Assert.Equal(dData.AddDays(2), oJanela.dtp_DataPr.Value.Date)
+        Assert.Equal(1, oJanela.Grelha.Table.Records.Count)
+        Assert.Equal("Maria Ávila", Valor(0, "Nome"))
     End Sub
 
     <Fact>

@@ -43,6 +43,8 @@ Public Class Lista
     ''' </summary>
     Function Lista_Mostra() As Record
         oFrm.ShowDialog()
+        ' Lets the caller's window become active again, so that a Tab the caller sends reaches it.
+        Application.DoEvents()
         myRecord = oFrm.Grelha.Table.CurrentRecord
         oFrm = Nothing
         Return myRecord

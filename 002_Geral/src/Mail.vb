@@ -81,9 +81,13 @@ Public Class Mail
 
             RaiseEvent Progresso("Ligar ao servidor")
             smtpClient.Host = eSmtp
-            ' Without authentication, the current Windows user's credentials are sent.
+            ' Without authentication, the current Windows user's credentials are sent where the
+            ' runtime supports them; Mono throws NotImplementedException and then sends no login.
             If (bAutentica = False) Then
-                smtpClient.UseDefaultCredentials = True
+                Try
+                    smtpClient.UseDefaultCredentials = True
+                Catch ex As NotImplementedException
+                End Try
             Else
                 smtpClient.UseDefaultCredentials = False
                 smtpClient.Credentials = New System.Net.NetworkCredential(eUser, ePwd)
