@@ -47,7 +47,20 @@ Public Class SemJanelaTests
         oLista.Lista_Prepara(dt)
         Assert.Equal(oLista.Grelha.FindForm.ClientSize.Width, oLista.Grelha.Width)
         Dim oRegisto As Syncfusion.Grouping.Record = Nothing
-        ComDialogos(Sub() oRegisto = oLista.Lista_Mostra(), SepaTests.Escolhe(2))
+        Assert.Empty(ComDialogos(Sub() oRegisto = oLista.Lista_Mostra(), SepaTests.Escolhe(2)))
+        Assert.Equal("B", oRegisto.GetValue("Código"))
+        ' A click on the column header picks nothing; a click on a row picks that row.
+        oLista.Lista_Prepara(dt)
+        Dim oTag As Object = "?"
+        Assert.Empty(ComDialogos(Sub() oRegisto = oLista.Lista_Mostra(),
+            Sub(f As Form)
+                Dim oTabela As DataGridView = oLista.Grelha.TableControl
+                Dim Clica = Sub(r As Drawing.Rectangle) GetType(Control).GetMethod("OnMouseDown", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(oTabela, {New MouseEventArgs(MouseButtons.Left, 1, r.X + 5, r.Y + 5, 0)})
+                Clica(oTabela.GetCellDisplayRectangle(0, -1, False))
+                oTag = f.Tag
+                Clica(oTabela.GetCellDisplayRectangle(0, 1, False))
+            End Sub))
+        Assert.Null(oTag)
         Assert.Equal("B", oRegisto.GetValue("Código"))
     End Sub
 

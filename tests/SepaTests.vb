@@ -223,6 +223,10 @@ Public Class SepaTests
         Guarda(dData, "001", 100.5D)
         Guarda(dData, "002", 50D)
         Guarda(dData, "003", 30D)
+        ' A row whose employee is no longer on file is left out of the file, its count and its sum.
+        Assert.True(New Geral.AcessoDados With {.ConectionString = oServidor.Ligacao("BELDEMEX")}.ExecutaSql(
+            "INSERT INTO isi_SEPA_Preparar (DataPrep, CodFunc, NIBFunc, NIBEmpresa, Montante, BncEmpresa, BalEmpresa, CntEmpresa, SepaFx) " &
+            "SELECT DataPrep, '999', NIBFunc, NIBEmpresa, 20, BncEmpresa, BalEmpresa, CntEmpresa, '' FROM isi_SEPA_Preparar WHERE CodFunc = '001'"))
         Carrega(dData)
         Assert.Equal({"Deve preencher a Pasta!"}, ComDialogos(Sub() oJanela.BtGerar.PerformClick()))
         Assert.Empty(IO.Directory.GetFiles(sPasta))

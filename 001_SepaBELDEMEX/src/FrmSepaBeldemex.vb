@@ -822,6 +822,7 @@ Public Class FrmSepaBeldemex
                                         Rec.SetValue("CntEmpresa", myDtFunc.Rows(0)("NIB").ToString)
 
                                     Else
+                                        IgnoraKeydows = True
                                         e.Inner.Cancel = True
                                         MsgBox("NIB Empresa vazio!", 16)
                                         currentCell.Renderer.ControlText = ""
@@ -1101,8 +1102,8 @@ Public Class FrmSepaBeldemex
     End Sub
     ''' <summary>
     ''' Builds one file per company account for dtp_DataPr's date. LerMovimentos_NIB gives one row
-    ''' per NIBEmpresa with its total in TotalNIB and its count in NrTrNIB. EscreveXML writes both
-    ''' unchanged into NbOfTxs and CtrlSum.
+    ''' per NIBEmpresa with its total in TotalNIB and its count in NrTrNIB. ProcessaBanco takes out
+    ''' the rows it leaves out of the file, and EscreveXML writes both into NbOfTxs and CtrlSum.
     ''' </summary>
     Public Sub ProcessaSepa()
 
@@ -1154,7 +1155,7 @@ Public Class FrmSepaBeldemex
     ''' <summary>
     ''' Gathers each transfer row into parallel arrays and passes them to EscreveXML. The arrays are
     ''' 1-based: index 0 stays empty and EscreveXML reads from 1. A row whose employee is not found
-    ''' gets no slot and is left out of the file.
+    ''' gets no slot and is left out of the file, and of dTotal and dNoTr.
     ''' </summary>
     Public Sub ProcessaBanco(ByVal dt As DataTable, ByVal dTotal As Decimal, ByVal dNoTr As Decimal, ByVal sNIBEmpresa As String, ByVal IBANEmpresa As String, ByVal BICEmpresa As String)
 
@@ -1250,6 +1251,10 @@ Public Class FrmSepaBeldemex
                     sDescrPostalFunc(Contador) = ""
                 End If
 
+            Else
+                ' A row left out of the file is taken out of its count and control sum as well.
+                dTotal = dTotal - Itm("Montante")
+                dNoTr = dNoTr - 1
             End If
         Next
 
@@ -1784,6 +1789,7 @@ Public Class FrmSepaBeldemex
 
         font.Dispose()
         sf.Dispose()
+        brush.Dispose()
 
     End Sub
 

@@ -1,7 +1,8 @@
 Imports Geral
 ''' <summary>
-''' Picker window over one list: dates, banks, agencies or accounts. Grelha is read-only. Enter or a
-''' left click takes the current record, stores its code in the matching public field and closes.
+''' Picker window over one list: dates, banks, agencies or accounts. Grelha is read-only. Enter takes
+''' the current record, a left click the record clicked; its code goes in the matching public field
+''' and the window closes.
 ''' Every handler below listens to the same Grelha and form events, so one selection runs all of
 ''' them, and each reads its own column.
 ''' </summary>
@@ -47,7 +48,7 @@ Public Class FrmListas
         If e.Inner.KeyCode = Keys.Return Then
 
 
-            If Grelha.Table.CurrentRecord IsNot Nothing Then
+            If Grelha.Table.CurrentRecord IsNot Nothing AndAlso TemColuna("Data") Then
 
                 ' Only a non-empty value replaces the field. The window still closes as a
                 ' selection, and the field keeps what it had.
@@ -79,10 +80,10 @@ Public Class FrmListas
 
     Private Sub Grelha_TableControlMouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Grelha.TableControlMouseDown
 
-        ' Any left click selects, using whichever record is current when this event fires.
-        If e.Button = Windows.Forms.MouseButtons.Left Then
+        ' A left click on a record selects that record; elsewhere it selects nothing.
+        If CliqueNumRegisto(e) Then
 
-            If Grelha.Table.CurrentRecord IsNot Nothing Then
+            If Grelha.Table.CurrentRecord IsNot Nothing AndAlso TemColuna("Data") Then
 
                 If Grelha.Table.CurrentRecord.GetValue("Data") > "" Then
                     DataSelecionada = Grelha.Table.CurrentRecord.GetValue("Data")
@@ -96,6 +97,24 @@ Public Class FrmListas
         End If
 
     End Sub
+
+    ''' <summary>
+    ''' True when the list has the column; each handler below reads only a list that has its own.
+    ''' </summary>
+    Private Function TemColuna(ByVal sColuna As String) As Boolean
+        Return CType(Grelha.DataSource, DataTable).Columns.Contains(sColuna)
+    End Function
+
+    ''' <summary>
+    ''' True for a left click on a record, which it makes current so that the handlers read the
+    ''' record clicked. A click on a header or outside the rows picks nothing.
+    ''' </summary>
+    Private Function CliqueNumRegisto(ByVal e As System.Windows.Forms.MouseEventArgs) As Boolean
+        Dim iLinha, iColuna As Integer
+        If e.Button <> Windows.Forms.MouseButtons.Left OrElse Not Grelha.TableControl.PointToRowCol(e.Location, iLinha, iColuna) Then Return False
+        If Not Grelha.TableControl.GetTableViewStyleInfo(iLinha, iColuna).TableCellIdentity.DisplayElement.IsRecord() Then Return False
+        Return Grelha.TableControl.CurrentCell.MoveTo(iLinha, iColuna)
+    End Function
 
     Private Sub FrmListas_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
 
@@ -134,7 +153,7 @@ Public Class FrmListas
         ' Runs on the same Enter as the date handler above and reads the bank code.
         If e.Inner.KeyCode = Keys.Return Then
 
-            If Grelha.Table.CurrentRecord IsNot Nothing Then
+            If Grelha.Table.CurrentRecord IsNot Nothing AndAlso TemColuna("Codigo") Then
 
                 If Grelha.Table.CurrentRecord.GetValue("CODIGO") > "" Then
                     BancoSelecionado = Grelha.Table.CurrentRecord.GetValue("Codigo")
@@ -158,9 +177,9 @@ Public Class FrmListas
 
     Private Sub GrelhaBco_TableControlMouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Grelha.TableControlMouseDown
 
-        If e.Button = Windows.Forms.MouseButtons.Left Then
+        If CliqueNumRegisto(e) Then
 
-            If Grelha.Table.CurrentRecord IsNot Nothing Then
+            If Grelha.Table.CurrentRecord IsNot Nothing AndAlso TemColuna("Codigo") Then
 
                 If Grelha.Table.CurrentRecord.GetValue("Codigo") > "" Then
                     BancoSelecionado = Grelha.Table.CurrentRecord.GetValue("Codigo")
@@ -209,7 +228,7 @@ Public Class FrmListas
 
         If e.Inner.KeyCode = Keys.Return Then
 
-            If Grelha.Table.CurrentRecord IsNot Nothing Then
+            If Grelha.Table.CurrentRecord IsNot Nothing AndAlso TemColuna("Codigo") Then
 
                 If Grelha.Table.CurrentRecord.GetValue("CODIGO") > "" Then
                     AgSelecionada = Grelha.Table.CurrentRecord.GetValue("Codigo")
@@ -233,9 +252,9 @@ Public Class FrmListas
 
     Private Sub GrelhaAg_TableControlMouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Grelha.TableControlMouseDown
 
-        If e.Button = Windows.Forms.MouseButtons.Left Then
+        If CliqueNumRegisto(e) Then
 
-            If Grelha.Table.CurrentRecord IsNot Nothing Then
+            If Grelha.Table.CurrentRecord IsNot Nothing AndAlso TemColuna("Codigo") Then
 
                 If Grelha.Table.CurrentRecord.GetValue("Codigo") > "" Then
                     AgSelecionada = Grelha.Table.CurrentRecord.GetValue("Codigo")
@@ -283,7 +302,7 @@ Public Class FrmListas
 
         If e.Inner.KeyCode = Keys.Return Then
 
-            If Grelha.Table.CurrentRecord IsNot Nothing Then
+            If Grelha.Table.CurrentRecord IsNot Nothing AndAlso TemColuna("Codigo") Then
 
                 If Grelha.Table.CurrentRecord.GetValue("CODIGO") > "" Then
                     ContaSelecionada = Grelha.Table.CurrentRecord.GetValue("Codigo")
@@ -307,9 +326,9 @@ Public Class FrmListas
 
     Private Sub GrelhaCt_TableControlMouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Grelha.TableControlMouseDown
 
-        If e.Button = Windows.Forms.MouseButtons.Left Then
+        If CliqueNumRegisto(e) Then
 
-            If Grelha.Table.CurrentRecord IsNot Nothing Then
+            If Grelha.Table.CurrentRecord IsNot Nothing AndAlso TemColuna("Codigo") Then
 
                 If Grelha.Table.CurrentRecord.GetValue("Codigo") > "" Then
                     ContaSelecionada = Grelha.Table.CurrentRecord.GetValue("Codigo")

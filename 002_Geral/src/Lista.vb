@@ -46,6 +46,7 @@ Public Class Lista
         ' Lets the caller's window become active again, so that a Tab the caller sends reaches it.
         Application.DoEvents()
         myRecord = oFrm.Grelha.Table.CurrentRecord
+        oFrm.Dispose()
         oFrm = Nothing
         Return myRecord
     End Function

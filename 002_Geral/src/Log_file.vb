@@ -12,7 +12,7 @@ Public Class Log_file
         Dim sFicheiro As String = sPerCursoFicheiro
         If sFicheiro.Trim = "" Then sFicheiro = Environment.GetEnvironmentVariable("PUBLIC") & "\isiLog_" & Date.Today.ToString("dd-MMM-yyyy") & ".txt"
 
-        Dim sw As StreamWriter
+        Dim sw As StreamWriter = Nothing
 
         Try
             ' Check if file already exists. If not, create file. 
@@ -24,10 +24,11 @@ Public Class Log_file
             End If
             ' Write to text file.
             sw.WriteLine(Date.Now() & ":" & sMensagem)
-            sw.Close()
             Return True
         Catch ex As IOException
             Return False
+        Finally
+            If sw IsNot Nothing Then sw.Close()
         End Try
 
     End Function

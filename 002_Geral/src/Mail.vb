@@ -75,9 +75,11 @@ Public Class Mail
             Return False
         End Try
 
+        Dim smtpClient As System.Net.Mail.SmtpClient = Nothing
+        Dim mailMessage As System.Net.Mail.MailMessage = Nothing
         Try
-            Dim smtpClient As System.Net.Mail.SmtpClient = New System.Net.Mail.SmtpClient()
-            Dim mailMessage As System.Net.Mail.MailMessage = New System.Net.Mail.MailMessage()
+            smtpClient = New System.Net.Mail.SmtpClient()
+            mailMessage = New System.Net.Mail.MailMessage()
 
             RaiseEvent Progresso("Ligar ao servidor")
             smtpClient.Host = eSmtp
@@ -114,7 +116,8 @@ Public Class Mail
             MsgBox(ex.ToString)
             Return False
         Finally
-
+            If mailMessage IsNot Nothing Then mailMessage.Dispose()
+            If smtpClient IsNot Nothing Then smtpClient.Dispose()
         End Try
 
     End Function

@@ -28,11 +28,14 @@ Namespace Syncfusion.Windows.Forms.Grid.Grouping
     End Class
 
     Public Class GridTableCellIdentity
-        Public Sub New(column As GridColumnDescriptor)
+        Public Sub New(column As GridColumnDescriptor, Optional displayElement As Global.Syncfusion.Grouping.Element = Nothing)
             Me.Column = column
+            Me.DisplayElement = displayElement
         End Sub
         ''' <summary>Nothing for the row header and outside the visible columns.</summary>
         Public ReadOnly Property Column As GridColumnDescriptor
+        ''' <summary>The row of the cell (filled in by GetTableViewStyleInfo).</summary>
+        Public ReadOnly Property DisplayElement As Global.Syncfusion.Grouping.Element
     End Class
 
     Public Class GridAppearance
@@ -214,8 +217,19 @@ Namespace Syncfusion.Windows.Forms.Grid.Grouping
 End Namespace
 
 Namespace Syncfusion.Grouping
+    ''' <summary>A row of the grid; only whether it shows a record is known.</summary>
+    Public Class Element
+        Private ReadOnly m_isRecord As Boolean
+        Friend Sub New(isRecord As Boolean)
+            m_isRecord = isRecord
+        End Sub
+        Public Function IsRecord() As Boolean
+            Return m_isRecord
+        End Function
+    End Class
+
     ''' <summary>One row of the bound table (also the new row being added). Column names ignore case;
-    ''' GetValue of a column the table lacks returns Nothing.</summary>
+    ''' a column the table lacks throws ArgumentException.</summary>
     Public Class Record
         Friend ReadOnly RowView As DataRowView
         Private ReadOnly m_owner As Global.Syncfusion.Windows.Forms.Grid.Grouping.GridGroupingControl
@@ -236,7 +250,8 @@ Namespace Syncfusion.Grouping
 
         Public Function GetValue(name As String) As Object
             Dim i = Ordinal(name)
-            Return If(i < 0, Nothing, RowView(i))
+            If i < 0 Then Throw New ArgumentException("No column " & name, NameOf(name))
+            Return RowView(i)
         End Function
 
         Public Sub SetValue(name As String, value As Object)

@@ -40,12 +40,21 @@ Namespace Syncfusion.Windows.Forms.Grid.Grouping
             End Get
         End Property
 
-        ''' <summary>Only TableCellIdentity.Column (Nothing outside the visible columns) and ReadOnly (the
-        ''' column's) are filled in.</summary>
+        ''' <summary>Only TableCellIdentity.Column (Nothing outside the visible columns), its
+        ''' DisplayElement and ReadOnly (the column's) are filled in.</summary>
         Public Function GetTableViewStyleInfo(rowIndex As Integer, colIndex As Integer) As GridTableCellStyleInfo
             Dim list = VisibleColumnList()
             Dim d = If(colIndex >= 1 AndAlso colIndex <= list.Count, Owner.TableDescriptor.Columns(list(colIndex - 1).Index), Nothing)
-            Return New GridTableCellStyleInfo With {.TableCellIdentity = New GridTableCellIdentity(d), .ReadOnly = d IsNot Nothing AndAlso d.ReadOnly}
+            Dim element As New Element(rowIndex >= 1 AndAlso rowIndex <= Rows.Count)
+            Return New GridTableCellStyleInfo With {.TableCellIdentity = New GridTableCellIdentity(d, element), .ReadOnly = d IsNot Nothing AndAlso d.ReadOnly}
+        End Function
+
+        ''' <summary>The cell (header cells included) at a point of this control; False elsewhere.</summary>
+        Public Function PointToRowCol(pt As System.Drawing.Point, ByRef rowIndex As Integer, ByRef colIndex As Integer) As Boolean
+            Dim hit = HitTest(pt.X, pt.Y)
+            rowIndex = hit.RowIndex + 1
+            colIndex = ColIndexOf(hit.ColumnIndex)
+            Return hit.Type = DataGridViewHitTestType.Cell OrElse hit.Type = DataGridViewHitTestType.RowHeader OrElse hit.Type = DataGridViewHitTestType.ColumnHeader
         End Function
 
         Public Function GetViewStyleInfo(rowIndex As Integer, colIndex As Integer) As GridTableCellStyleInfo
