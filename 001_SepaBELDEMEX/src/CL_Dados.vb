@@ -8,7 +8,7 @@ Public Class CL_Dados
         Return Replace(oValor.ToString, "'", "''")
     End Function
     'SEPA preparação
-    Function ExisteTabela() As Boolean
+    Function NaoExisteTabela() As Boolean
         ' True means the table was NOT found: a zero count or no row gives True. An existing table
         ' or a failed query gives False, so a query error reads the same as an existing table.
         Dim sSelect As String = String.Empty
@@ -37,8 +37,8 @@ Public Class CL_Dados
         Return bRet
     End Function
     ''' <summary>
-    ''' CREATE TABLE errors if the table already exists, so call this only when ExisteTabela returns
-    ''' True. Returns the result of ExecutaSqlEmTransacao.
+    ''' CREATE TABLE errors if the table already exists, so call this only when NaoExisteTabela
+    ''' returns True. Returns the result of ExecutaSqlEmTransacao.
     ''' </summary>
     Function CriaTabela() As Boolean
         Dim sSQL As String = String.Empty

@@ -29,7 +29,7 @@ Public Class FrmSepaBeldemex
     Dim Letras(61, 2) As String
     Dim oDados As New CL_Dados
     Dim myDtDetalhe, dtDetalhe As DataTable
-    Dim myDtDetalheimp, dtDetalheImp As DataTable
+    Dim myDtDetalheImp, dtDetalheImp As DataTable
     Dim dtFuncGrelha As DataTable
     Dim myDtFunc As DataTable
     ''' <summary>
@@ -50,7 +50,7 @@ Public Class FrmSepaBeldemex
     ''' Set by a rejected grid cell. The next grid KeyDown is then skipped once, so that key does
     ''' not move on to another cell.
     ''' </summary>
-    Dim IgnoraKeydows As Boolean = False
+    Dim IgnoraKeyDown As Boolean = False
     ''' <summary>
     ''' Full path of the last file EscreveXML wrote. ProcessaSepa stores it against the rows just
     ''' transferred.
@@ -534,7 +534,7 @@ Public Class FrmSepaBeldemex
 
     Public Sub CriaTabelaSepa()
 
-        If oDados.ExisteTabela = True Then
+        If oDados.NaoExisteTabela = True Then
             oDados.CriaTabela()
         End If
 
@@ -822,7 +822,7 @@ Public Class FrmSepaBeldemex
                                         Rec.SetValue("CntEmpresa", myDtFunc.Rows(0)("NIB").ToString)
 
                                     Else
-                                        IgnoraKeydows = True
+                                        IgnoraKeyDown = True
                                         e.Inner.Cancel = True
                                         MsgBox("NIB Empresa vazio!", 16)
                                         currentCell.Renderer.ControlText = ""
@@ -842,7 +842,7 @@ Public Class FrmSepaBeldemex
                                         Rec.SetValue("CntEmpresa", Tb_Conta.Text.ToString)
 
                                     Else
-                                        IgnoraKeydows = True
+                                        IgnoraKeyDown = True
                                         e.Inner.Cancel = True
                                         MsgBox("NIB Empresa vazio!", 16)
                                         currentCell.Renderer.ControlText = ""
@@ -851,20 +851,20 @@ Public Class FrmSepaBeldemex
                                 End If
 
                             Else
-                                IgnoraKeydows = True
+                                IgnoraKeyDown = True
                                 e.Inner.Cancel = True
                                 MsgBox("NIB Funcionário vazio!", 16)
                                 currentCell.Renderer.ControlText = ""
                             End If
                         Else
-                            IgnoraKeydows = True
+                            IgnoraKeyDown = True
                             e.Inner.Cancel = True
                             MsgBox("O Modo Pagamento do Funcionário não é Transferência!", 16)
                             currentCell.Renderer.ControlText = ""
                         End If
 
                     Else
-                        IgnoraKeydows = True
+                        IgnoraKeyDown = True
                         e.Inner.Cancel = True
                         MsgBox("O Funcionário indicado não existe!", 16)
                         currentCell.Renderer.ControlText = ""
@@ -884,13 +884,13 @@ Public Class FrmSepaBeldemex
                     ' Any text that TransformaEmDouble turns into 0 is refused. Negative amounts
                     ' pass here, but GravarPreparar does not write them.
                     If TransformaEmDouble(currentCell.Renderer.ControlText) = 0 Then
-                        IgnoraKeydows = True
+                        IgnoraKeyDown = True
                         e.Inner.Cancel = True
                         MsgBox("Valor Inválido!", 16)
                         currentCell.Renderer.ControlText = ""
                     End If
                 Else
-                    IgnoraKeydows = True
+                    IgnoraKeyDown = True
                     e.Inner.Cancel = True
                     MsgBox("Valor Inválido!", 16)
                     currentCell.Renderer.ControlText = ""
@@ -912,8 +912,8 @@ Public Class FrmSepaBeldemex
 
         ' Skips exactly one key after a refused cell, leaving the current cell where the refusal
         ' put it.
-        If IgnoraKeydows = True Then
-            IgnoraKeydows = False
+        If IgnoraKeyDown = True Then
+            IgnoraKeyDown = False
             Exit Sub
         End If
 
@@ -1918,14 +1918,14 @@ Public Class FrmSepaBeldemex
         Dim DataC As String
 
         DataC = Format(dtp_DataPr.Value, "yyyy-MM-dd")
-        myDtDetalheimp = oDados.LerData_Imp(DataC)
-        If myDtDetalheimp.Rows.Count > 0 Then
-            dtDetalheImp = myDtDetalheimp.Clone
+        myDtDetalheImp = oDados.LerData_Imp(DataC)
+        If myDtDetalheImp.Rows.Count > 0 Then
+            dtDetalheImp = myDtDetalheImp.Clone
             ' Same pattern as CarregaDetalhe: a full copy when rows exist, the columns only
             ' otherwise.
-            dtDetalheImp = myDtDetalheimp.Copy
+            dtDetalheImp = myDtDetalheImp.Copy
         Else
-            dtDetalheImp = myDtDetalheimp.Clone
+            dtDetalheImp = myDtDetalheImp.Clone
         End If
 
     End Sub

@@ -7,7 +7,7 @@ Module Variaveis
     ''' Alert boxes pair this background with the white foreground below.
     ''' </summary>
     Public myboxAlertBackColor As System.Drawing.Color = System.Drawing.Color.FromArgb(0, 115, 198)
-    Public myboxAlertForekColor As System.Drawing.Color = System.Drawing.Color.White
+    Public myboxAlertForeColor As System.Drawing.Color = System.Drawing.Color.White
 
     Public mySession As cl_sessao
 End Module

@@ -194,7 +194,7 @@ Public Class FrmListas
 
     End Sub
 
-    Private Sub FrmRubricasBco_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
+    Private Sub FrmListasBco_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
 
         ' Same rule as for the date: without "CR" the bank code is cleared.
         If Microsoft.VisualBasic.Left(Me.Tag, 2) = "CR" Then
@@ -207,7 +207,7 @@ Public Class FrmListas
 
     End Sub
 
-    Private Sub FrmRubricasBco_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
+    Private Sub FrmListasBco_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
 
         If e.KeyData = Keys.Escape Then
             Me.Close()
@@ -269,7 +269,7 @@ Public Class FrmListas
 
     End Sub
 
-    Private Sub FrmRubricasAg_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
+    Private Sub FrmListasAg_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
 
         If Microsoft.VisualBasic.Left(Me.Tag, 2) = "CR" Then
             'está bem
@@ -281,7 +281,7 @@ Public Class FrmListas
 
     End Sub
 
-    Private Sub FrmRubricasAg_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
+    Private Sub FrmListasAg_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
 
         If e.KeyData = Keys.Escape Then
             Me.Close()
@@ -343,7 +343,7 @@ Public Class FrmListas
 
     End Sub
 
-    Private Sub FrmRubricasCt_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
+    Private Sub FrmListasCt_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
 
         If Microsoft.VisualBasic.Left(Me.Tag, 2) = "CR" Then
             'está bem
@@ -355,7 +355,7 @@ Public Class FrmListas
 
     End Sub
 
-    Private Sub FrmRubricasCt_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
+    Private Sub FrmListasCt_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
 
         If e.KeyData = Keys.Escape Then
             Me.Close()

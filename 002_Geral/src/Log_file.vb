@@ -7,9 +7,9 @@ Public Class Log_file
     ''' isiLog_05-Mar-&lt;year&gt;.txt. The month name follows the current culture. Only IOException
     ''' returns False; other exceptions propagate.
     ''' </summary>
-    Function Log_escrever(ByVal sPerCursoFicheiro As String, ByVal sMensagem As String) As Boolean
+    Function Log_escrever(ByVal sPercursoFicheiro As String, ByVal sMensagem As String) As Boolean
 
-        Dim sFicheiro As String = sPerCursoFicheiro
+        Dim sFicheiro As String = sPercursoFicheiro
         If sFicheiro.Trim = "" Then sFicheiro = Environment.GetEnvironmentVariable("PUBLIC") & "\isiLog_" & Date.Today.ToString("dd-MMM-yyyy") & ".txt"
 
         Dim sw As StreamWriter = Nothing
