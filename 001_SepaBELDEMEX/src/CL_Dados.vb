@@ -66,7 +66,7 @@ Public Class CL_Dados
         dDados.Add(sSQL)
         Dim AcDat As New Geral.AcessoDados
         AcDat.ConectionString = Variaveis.mySession.ConnectionString.ToString
-        bRet = AcDat.ExecutaSqlEmTransacao((dDados))
+        bRet = AcDat.ExecutaSqlEmTransacao(dDados)
         AcDat = Nothing
         Return bRet
     End Function
@@ -158,7 +158,7 @@ Public Class CL_Dados
         Next
         Dim AcDat As New Geral.AcessoDados
         AcDat.ConectionString = Variaveis.mySession.ConnectionString.ToString
-        bRet = AcDat.ExecutaSqlEmTransacao((dDados))
+        bRet = AcDat.ExecutaSqlEmTransacao(dDados)
         AcDat = Nothing
         Return bRet
     End Function
@@ -290,7 +290,7 @@ Public Class CL_Dados
         Next
         Dim AcDat As New Geral.AcessoDados
         AcDat.ConectionString = Variaveis.mySession.ConnectionString.ToString
-        bRet = AcDat.ExecutaSqlEmTransacao((dDados))
+        bRet = AcDat.ExecutaSqlEmTransacao(dDados)
         AcDat = Nothing
         Return bRet
     End Function

@@ -7,11 +7,10 @@ Public Class Cl_Listas
         Dim clDados As New CL_Funcionarios
         Dim dtDados As New DataTable
         Dim sR As String = String.Empty
-        Dim sPath As String = String.Empty
         Dim rRec As Syncfusion.Grouping.Record
         Dim lst As New Geral.Lista
         Try
-            dtDados = (clDados.Lista)
+            dtDados = clDados.Lista
             lst.Titulo = "Lista de Funcionários"
             lst.LarguraDaJanela = 600
             lst.Lista_Prepara(dtDados)
@@ -35,11 +34,10 @@ Public Class Cl_Listas
         Dim clDados As New Cl_Bancos
         Dim dtDados As New DataTable
         Dim sR As String = String.Empty
-        Dim sPath As String = String.Empty
         Dim rRec As Syncfusion.Grouping.Record
         Dim lst As New Geral.Lista
         Try
-            dtDados = (clDados.ListaBancos)
+            dtDados = clDados.ListaBancos
             lst.Titulo = "Lista de Bancos"
             lst.LarguraDaJanela = 600
             lst.Lista_Prepara(dtDados)
@@ -61,11 +59,10 @@ Public Class Cl_Listas
         Dim clDados As New Cl_Bancos
         Dim dtDados As New DataTable
         Dim sR As String = String.Empty
-        Dim sPath As String = String.Empty
         Dim rRec As Syncfusion.Grouping.Record
         Dim lst As New Geral.Lista
         Try
-            dtDados = (clDados.ListaAgencias(sBanco))
+            dtDados = clDados.ListaAgencias(sBanco)
             lst.Titulo = "Lista de Agências"
             lst.LarguraDaJanela = 600
             lst.Lista_Prepara(dtDados)
@@ -87,11 +84,10 @@ Public Class Cl_Listas
         Dim clDados As New Cl_Bancos
         Dim dtDados As New DataTable
         Dim sR As String = String.Empty
-        Dim sPath As String = String.Empty
         Dim rRec As Syncfusion.Grouping.Record
         Dim lst As New Geral.Lista
         Try
-            dtDados = (clDados.ListaContas(sBanco, sAg))
+            dtDados = clDados.ListaContas(sBanco, sAg)
             lst.Titulo = "Lista de Contas"
             lst.LarguraDaJanela = 600
             lst.Lista_Prepara(dtDados)
@@ -110,11 +106,10 @@ Public Class Cl_Listas
         Dim clDados As New CL_Dados
         Dim dtDados As New DataTable
         Dim sR As String = String.Empty
-        Dim sPath As String = String.Empty
         Dim rRec As Syncfusion.Grouping.Record
         Dim lst As New Geral.Lista
         Try
-            dtDados = (clDados.ListaDatas)
+            dtDados = clDados.ListaDatas
             lst.Titulo = "Datas"
             ' The window is narrower and only one column is sized, because ListaDatas returns just
             ' the Data column.

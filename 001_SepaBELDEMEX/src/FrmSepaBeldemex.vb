@@ -120,11 +120,11 @@ Public Class FrmSepaBeldemex
         Dim ini As New Geral.ini With {.FicheiroIni = XmlIni}
 
         'Se não ficheiro .Isi ou se as chaves estão vazias, cria a ligação aos dados
-        If IO.File.Exists(mySession.FicheiroIni.ToString) = False Then
+        If IO.File.Exists(mySession.FicheiroIni) = False Then
             Dim dad As New Geral.Base
             ' When setup fails, End stops the whole application at once and no Closing handler
             ' runs.
-            If dad.Ligacaodados_Criar(mySession.FicheiroIni.ToString) = False Then
+            If dad.Ligacaodados_Criar(mySession.FicheiroIni) = False Then
                 dad = Nothing
                 End
             End If
@@ -133,7 +133,7 @@ Public Class FrmSepaBeldemex
             ' missing file.
             If ini.Ler("SQL", "Servidor") = "" Or ini.Ler("Sql", "Username") = "" Or ini.Ler("Sql", "Password") = "" Or ini.Ler("Sql", "Empresa") = "" Then
                 Dim dad As New Geral.Base
-                If dad.Ligacaodados_Criar(mySession.FicheiroIni.ToString) = False Then
+                If dad.Ligacaodados_Criar(mySession.FicheiroIni) = False Then
                     dad = Nothing
                     End
                 End If
@@ -144,12 +144,12 @@ Public Class FrmSepaBeldemex
 
         ' If this returns False, the session keeps only the settings path and sEmpresaNome stays
         ' unset. MsgId is then the timestamp alone.
-        If oDados.LigacaoBaseDados(ConnKey, ServidorKey, SqlUserKey, SqlPasswordKey, sEmpresa, mySession.FicheiroIni.ToString) Then
+        If oDados.LigacaoBaseDados(ConnKey, ServidorKey, SqlUserKey, SqlPasswordKey, sEmpresa, mySession.FicheiroIni) Then
             With mySession
                 .ConnectionString = ConnKey
-                .Servidor = ServidorKey.ToString
-                .SqlUser = SqlUserKey.ToString
-                .SqlPassword = SqlPasswordKey.ToString
+                .Servidor = ServidorKey
+                .SqlUser = SqlUserKey
+                .SqlPassword = SqlPasswordKey
                 .NomeBaseDados = sEmpresa
                 .FicheiroIni = Environment.GetEnvironmentVariable("PUBLIC") + "\LORVENO\isiSepaBeldemex.isi"
             End With
@@ -160,8 +160,6 @@ Public Class FrmSepaBeldemex
 
         Dim myM As New Geral.Sistema
         myM = Nothing
-
-        oDados = Nothing
 
     End Sub
 
@@ -247,7 +245,7 @@ Public Class FrmSepaBeldemex
         ' Any non-empty code counts as a pick. The Tab moves focus out of the box, so its
         ' Validating checks the picked code at once.
         If Valor > "" Then
-            Tb_Banco.Text = Valor.ToString()
+            Tb_Banco.Text = Valor
             Tb_Banco.Select()
             SendKeys.Send("{TAB}")
         Else
@@ -269,7 +267,7 @@ Public Class FrmSepaBeldemex
         ' known code is entered or the box is emptied.
         If myLista.Item(0) = "0" Then
             e.Cancel = True
-            MsgBox("O Banco indicado não existe!", 16)
+            MsgBox("O Banco indicado não existe!", vbCritical)
         Else
             e.Cancel = False
         End If
@@ -280,9 +278,9 @@ Public Class FrmSepaBeldemex
 
         Dim myDadosL As New Cl_Listas
         Dim Valor As String
-        Valor = myDadosL.Agencias(Tb_Banco.Text.ToString)
+        Valor = myDadosL.Agencias(Tb_Banco.Text)
         If Valor > "" Then
-            Tb_Ag.Text = Valor.ToString()
+            Tb_Ag.Text = Valor
             Tb_Ag.Select()
             SendKeys.Send("{TAB}")
         Else
@@ -301,7 +299,7 @@ Public Class FrmSepaBeldemex
         Dim myLista As List(Of String) = myDados.Agencia(Tb_Ag.Text, Tb_Banco.Text)
         If myLista.Item(0) = "0" Then
             e.Cancel = True
-            MsgBox("A Agência indicada não existe!", 16)
+            MsgBox("A Agência indicada não existe!", vbCritical)
         Else
             e.Cancel = False
         End If
@@ -311,9 +309,9 @@ Public Class FrmSepaBeldemex
 
         Dim myDadosL As New Cl_Listas
         Dim Valor As String
-        Valor = myDadosL.Contas(Tb_Banco.Text.ToString, Tb_Ag.Text.ToString)
+        Valor = myDadosL.Contas(Tb_Banco.Text, Tb_Ag.Text)
         If Valor > "" Then
-            Tb_Conta.Text = Valor.ToString()
+            Tb_Conta.Text = Valor
             Tb_Conta.Select()
             SendKeys.Send("{TAB}")
         Else
@@ -332,7 +330,7 @@ Public Class FrmSepaBeldemex
         Dim myLista As List(Of String) = myDados.Conta(Tb_Conta.Text, Tb_Banco.Text, Tb_Ag.Text)
         If myLista.Item(0) = "0" Then
             e.Cancel = True
-            MsgBox("A Conta indicada não existe!", 16)
+            MsgBox("A Conta indicada não existe!", vbCritical)
         Else
             e.Cancel = False
         End If
@@ -374,7 +372,7 @@ Public Class FrmSepaBeldemex
 
         ' Checked before anything is saved, so a missing folder leaves the database untouched.
         If Tb_Folder.Text = "" Then
-            MsgBox("Deve preencher a Pasta!", 16)
+            MsgBox("Deve preencher a Pasta!", vbCritical)
             Bt_Folder.Focus()
             Exit Sub
         End If
@@ -392,7 +390,7 @@ Public Class FrmSepaBeldemex
         Limpar()
 
         dtp_DataPr.Select()
-        MsgBox("Geração Sepa concluída!", 16)
+        MsgBox("Geração Sepa concluída!", vbCritical)
 
     End Sub
 
@@ -613,7 +611,7 @@ Public Class FrmSepaBeldemex
         Letras(31, 2) = " "
         Letras(32, 1) = "!"
         Letras(32, 2) = " "
-        Letras(33, 1) = Chr(34)
+        Letras(33, 1) = ControlChars.Quote
         Letras(33, 2) = " "
         Letras(34, 1) = "@"
         Letras(34, 2) = " "
@@ -705,7 +703,6 @@ Public Class FrmSepaBeldemex
         ' Copying is allowed only when the loaded date already has stored rows.
         If myDtDetalhe.Rows.Count > 0 Then
             bPodeCopiar = True
-            dtDetalhe = myDtDetalhe.Clone
             ' dtDetalhe ends up as a full copy, so grid edits never touch myDtDetalhe. With no
             ' rows it gets the columns only, so new rows can still be added.
             dtDetalhe = myDtDetalhe.Copy
@@ -722,7 +719,7 @@ Public Class FrmSepaBeldemex
         Dim Valor As String
         Valor = myDadosL.DatasPreparadas
         If Valor > "" Then
-            dtp_DataPr.Value = CDate(Valor.ToString())
+            dtp_DataPr.Value = CDate(Valor)
             ' The Tab leaves the date picker, whose Validating loads that date's preparation
             ' unless myQueroSair is True.
             dtp_DataPr.Select()
@@ -788,7 +785,7 @@ Public Class FrmSepaBeldemex
                 If currentCell.Renderer.ControlText > "" Then
 
                     Dim oDadosFunc = New CL_Funcionarios()
-                    myDtFunc = oDadosFunc.Ler(currentCell.Renderer.ControlText.ToString)
+                    myDtFunc = oDadosFunc.Ler(currentCell.Renderer.ControlText)
 
                     If myDtFunc.Rows.Count > 0 Then
 
@@ -813,7 +810,7 @@ Public Class FrmSepaBeldemex
                                 If Cb_Disponibilidade.Checked = False Then
                                     If myDtFunc.Rows(0)("NIB").ToString <> "" Then
 
-                                        Rec.SetValue("CodFunc", currentCell.Renderer.ControlText.ToString)
+                                        Rec.SetValue("CodFunc", currentCell.Renderer.ControlText)
                                         Rec.SetValue("Nome", myDtFunc.Rows(0)("Nome").ToString)
                                         Rec.SetValue("NIBFunc", myDtFunc.Rows(0)("NIBFun").ToString)
                                         Rec.SetValue("NIBEmpresa", myDtFunc.Rows(0)("NIB").ToString)
@@ -824,7 +821,7 @@ Public Class FrmSepaBeldemex
                                     Else
                                         IgnoraKeyDown = True
                                         e.Inner.Cancel = True
-                                        MsgBox("NIB Empresa vazio!", 16)
+                                        MsgBox("NIB Empresa vazio!", vbCritical)
                                         currentCell.Renderer.ControlText = ""
                                         Exit Sub
                                     End If
@@ -833,18 +830,18 @@ Public Class FrmSepaBeldemex
                                     ' to both NIBEmpresa and CntEmpresa.
                                     If Tb_Conta.Text <> "" And Tb_Banco.Text <> "" And Tb_Ag.Text <> "" Then
 
-                                        Rec.SetValue("CodFunc", currentCell.Renderer.ControlText.ToString)
+                                        Rec.SetValue("CodFunc", currentCell.Renderer.ControlText)
                                         Rec.SetValue("Nome", myDtFunc.Rows(0)("Nome").ToString)
                                         Rec.SetValue("NIBFunc", myDtFunc.Rows(0)("NIBFun").ToString)
-                                        Rec.SetValue("NIBEmpresa", Tb_Conta.Text.ToString)
-                                        Rec.SetValue("BncEmpresa", Tb_Banco.Text.ToString)
-                                        Rec.SetValue("BalEmpresa", Tb_Ag.Text.ToString)
-                                        Rec.SetValue("CntEmpresa", Tb_Conta.Text.ToString)
+                                        Rec.SetValue("NIBEmpresa", Tb_Conta.Text)
+                                        Rec.SetValue("BncEmpresa", Tb_Banco.Text)
+                                        Rec.SetValue("BalEmpresa", Tb_Ag.Text)
+                                        Rec.SetValue("CntEmpresa", Tb_Conta.Text)
 
                                     Else
                                         IgnoraKeyDown = True
                                         e.Inner.Cancel = True
-                                        MsgBox("NIB Empresa vazio!", 16)
+                                        MsgBox("NIB Empresa vazio!", vbCritical)
                                         currentCell.Renderer.ControlText = ""
                                         Exit Sub
                                     End If
@@ -853,20 +850,20 @@ Public Class FrmSepaBeldemex
                             Else
                                 IgnoraKeyDown = True
                                 e.Inner.Cancel = True
-                                MsgBox("NIB Funcionário vazio!", 16)
+                                MsgBox("NIB Funcionário vazio!", vbCritical)
                                 currentCell.Renderer.ControlText = ""
                             End If
                         Else
                             IgnoraKeyDown = True
                             e.Inner.Cancel = True
-                            MsgBox("O Modo Pagamento do Funcionário não é Transferência!", 16)
+                            MsgBox("O Modo Pagamento do Funcionário não é Transferência!", vbCritical)
                             currentCell.Renderer.ControlText = ""
                         End If
 
                     Else
                         IgnoraKeyDown = True
                         e.Inner.Cancel = True
-                        MsgBox("O Funcionário indicado não existe!", 16)
+                        MsgBox("O Funcionário indicado não existe!", vbCritical)
                         currentCell.Renderer.ControlText = ""
                     End If
 
@@ -886,13 +883,13 @@ Public Class FrmSepaBeldemex
                     If TransformaEmDouble(currentCell.Renderer.ControlText) = 0 Then
                         IgnoraKeyDown = True
                         e.Inner.Cancel = True
-                        MsgBox("Valor Inválido!", 16)
+                        MsgBox("Valor Inválido!", vbCritical)
                         currentCell.Renderer.ControlText = ""
                     End If
                 Else
                     IgnoraKeyDown = True
                     e.Inner.Cancel = True
-                    MsgBox("Valor Inválido!", 16)
+                    MsgBox("Valor Inválido!", vbCritical)
                     currentCell.Renderer.ControlText = ""
                 End If
 
@@ -978,7 +975,7 @@ Public Class FrmSepaBeldemex
             dtp_Copia.Value = Now
         Else
             Dim sMensagem As String = "Não é possível proceder à cópia!" & vbNewLine & "Deve carregar uma Preparação já existente."
-            MsgBox(sMensagem, 16)
+            MsgBox(sMensagem, vbCritical)
             Exit Sub
         End If
 
@@ -1015,7 +1012,7 @@ Public Class FrmSepaBeldemex
             NewRow.Item("CntEmpresa") = Rec.GetValue("CntEmpresa").ToString
             oDadosTb.Rows.Add(NewRow)
 
-            oDados.EscreverUmaPreparacao(oDadosTb, TransformaEmInteiro(0))
+            oDados.EscreverUmaPreparacao(oDadosTb, 0)
 
         Next
 
@@ -1373,10 +1370,9 @@ Public Class FrmSepaBeldemex
         Dim AuxValor As String
         Dim sData As String = Format(Now, "yyyy-MM-ddTHH:mm:ss")
         Dim sIdent As String
-        Dim IsFirstName As Boolean = True
 
         XMLSettings.Indent = True
-        XMLSettings.IndentChars = Chr(9)
+        XMLSettings.IndentChars = vbTab
 
         ' The name carries the time to the second. Two calls in the same second build the same
         ' path, and the second file overwrites the first.
@@ -1564,7 +1560,7 @@ Public Class FrmSepaBeldemex
             xmlwriter.WriteEndElement()                                     ' </ChrgBr>
 
             '''<CdtTrfTxInf>
-            For Contador As Integer = 1 To CInt(dValorFun.Length) - 1
+            For Contador As Integer = 1 To dValorFun.Length - 1
 
                 ' Slot 0 is never written, because the loop starts at 1.
                 xmlwriter.WriteStartElement("CdtTrfTxInf")                  ' <CdtTrfTxInf>
@@ -1920,7 +1916,6 @@ Public Class FrmSepaBeldemex
         DataC = Format(dtp_DataPr.Value, "yyyy-MM-dd")
         myDtDetalheImp = oDados.LerData_Imp(DataC)
         If myDtDetalheImp.Rows.Count > 0 Then
-            dtDetalheImp = myDtDetalheImp.Clone
             ' Same pattern as CarregaDetalhe: a full copy when rows exist, the columns only
             ' otherwise.
             dtDetalheImp = myDtDetalheImp.Copy

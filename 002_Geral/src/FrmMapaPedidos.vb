@@ -182,7 +182,7 @@ Public Class FrmMapaPedidos
 
         Catch ex As Exception
 
-            MsgBox(ex.Message.ToString, vbCritical, "Emissor de Mapas")
+            MsgBox(ex.Message, vbCritical, "Emissor de Mapas")
             Return False
         End Try
     End Function
@@ -217,7 +217,7 @@ Public Class FrmMapaPedidos
 
         Catch ex As Exception
 
-            MsgBox(ex.Message.ToString, vbCritical, "Emissor de Mapas")
+            MsgBox(ex.Message, vbCritical, "Emissor de Mapas")
             Return False
         End Try
     End Function
@@ -248,7 +248,7 @@ Public Class FrmMapaPedidos
 
         Catch ex As Exception
 
-            MsgBox(ex.Message.ToString, vbCritical, "Emissor de Mapas")
+            MsgBox(ex.Message, vbCritical, "Emissor de Mapas")
             Return False
         End Try
     End Function
@@ -277,7 +277,7 @@ Public Class FrmMapaPedidos
 
         Catch ex As Exception
 
-            MsgBox(ex.Message.ToString, vbCritical, "Emissor de Mapas")
+            MsgBox(ex.Message, vbCritical, "Emissor de Mapas")
             Return False
         End Try
     End Function
@@ -308,7 +308,7 @@ Public Class FrmMapaPedidos
 
         Catch ex As Exception
 
-            MsgBox(ex.Message.ToString, vbCritical, "Emissor de Mapas")
+            MsgBox(ex.Message, vbCritical, "Emissor de Mapas")
             Return False
         End Try
     End Function

@@ -71,7 +71,7 @@ Public Class Mail
             ini = Nothing
 
         Catch ex As Exception
-            MsgBox(ex.Message.ToString)
+            MsgBox(ex.Message)
             Return False
         End Try
 
@@ -98,12 +98,11 @@ Public Class Mail
             smtpClient.EnableSsl = bSsl
 
             RaiseEvent Progresso("Compor Mensagem")
-            mailMessage = New System.Net.Mail.MailMessage()
             ' An empty De setting makes MailAddress throw, so the send is reported as failed.
             mailMessage.From = New System.Net.Mail.MailAddress(eDe)
-            If sPara.Trim > "" Then mailMessage.To.Add(sPara.ToString)
-            If sCC.Trim > "" Then mailMessage.CC.Add(sCC.ToString)
-            If sBcc.Trim > "" Then mailMessage.Bcc.Add(sBcc.ToString)
+            If sPara.Trim > "" Then mailMessage.To.Add(sPara)
+            If sCC.Trim > "" Then mailMessage.CC.Add(sCC)
+            If sBcc.Trim > "" Then mailMessage.Bcc.Add(sBcc)
             If eBcc.Trim > "" Then mailMessage.Bcc.Add(eBcc)
             mailMessage.Subject = sAssunto.ToString
             mailMessage.IsBodyHtml = bHtml
