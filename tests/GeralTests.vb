@@ -1,7 +1,7 @@
 Imports Geral
 ''' <summary>
-''' The library's jobs G4 to G7 as a caller runs them, each answering its own dialogs with
-''' ComDialogos. G4 sends to aiosmtpd (Debian's python3-aiosmtpd) on a free loopback port.
+''' The library's jobs as a caller runs them, each answering its own dialogs with
+''' ComDialogos. Mail sends to aiosmtpd (Debian's python3-aiosmtpd) on a free loopback port.
 ''' </summary>
 Public Class GeralTests
 
@@ -45,7 +45,7 @@ Public Class GeralTests
                         End Sub))
 
             Dim bEnviado As Boolean
-            Assert.Empty(ComDialogos(Sub() bEnviado = oMail.Enviar("para@exemplo.pt", "", "copia@exemplo.pt", "Assunto G4", "Corpo G4", False)))
+            Assert.Empty(ComDialogos(Sub() bEnviado = oMail.Enviar("para@exemplo.pt", "", "copia@exemplo.pt", "Assunto", "Corpo", False)))
             Assert.True(bEnviado)
             Assert.Equal({"Ler configurações", "Ligar ao servidor", "Compor Mensagem", "Enviar mensagem"}, lPassos)
         Finally
@@ -53,7 +53,7 @@ Public Class GeralTests
         End Try
         Dim sRecebido As String = oSmtp.StandardError.ReadToEnd
         Assert.Contains("From: ana@exemplo.pt", sRecebido)
-        Assert.Contains("Subject: Assunto G4", sRecebido)
+        Assert.Contains("Subject: Assunto", sRecebido)
         Assert.Contains("RCPT TO:<copia@exemplo.pt>", sRecebido)
         Assert.Contains("RCPT TO:<arquivo@exemplo.pt>", sRecebido)
         IO.File.Delete(sIni)

@@ -2,7 +2,7 @@ Imports SepaBELDEMEX
 Imports Syncfusion.Windows.Forms.Grid.Grouping
 
 ''' <summary>
-''' Jobs J1 to J9 of the main window, as the program joins them: the window is shown with a
+''' The main window's jobs, as the program joins them: the window is shown with a
 ''' settings file pointing at a fresh SQL Server stand-in holding the sample rows, its buttons are
 ''' pressed and its grid is driven as a user would, and the dialogs are answered by Dialogos.
 ''' </summary>
@@ -96,7 +96,7 @@ Public Class SepaTests
     End Function
 
     <Fact>
-    Public Sub J1_PrimeiroArranquePedeALigacaoEDepoisLeOFicheiro()
+    Public Sub PrimeiroArranquePedeALigacaoEDepoisLeOFicheiro()
         Assert.Empty(ComDialogos(Sub() Abre(False), "127.0.0.1," & oServidor.Porta, "sa", "segredo", "BELDEMEX"))
         Dim oIni As New Geral.ini With {.FicheiroIni = sIni}
         Assert.Equal("BELDEMEX", oIni.Ler("SQL", "Empresa"))
@@ -109,7 +109,7 @@ Public Class SepaTests
     End Sub
 
     <Fact>
-    Public Sub J2_AtualizarMostraAPreparacaoEReticenciasEscolheUmaData()
+    Public Sub AtualizarMostraAPreparacaoEReticenciasEscolheUmaData()
         Abre()
         Guarda(dData, "001", 100.5D)
         Guarda(dData, "002", 50D)
@@ -128,7 +128,7 @@ Public Class SepaTests
     End Sub
 
     <Fact>
-    Public Sub J3_CodigoDoFuncionarioPreencheALinhaEEnterSegueParaOValor()
+    Public Sub CodigoDoFuncionarioPreencheALinhaEEnterSegueParaOValor()
         Abre()
         Carrega(dData)
         Assert.Empty(Escreve(1, 1, "001"))
@@ -141,7 +141,7 @@ Public Class SepaTests
     End Sub
 
     <Fact>
-    Public Sub J3_RecusaFuncionariosSemTransferenciaOuSemContasEValorZero()
+    Public Sub RecusaFuncionariosSemTransferenciaOuSemContasEValorZero()
         Dim oAcesso As New Geral.AcessoDados With {.ConectionString = oServidor.Ligacao("BELDEMEX")}
         Abre()
         oAcesso.ExecutaSql("INSERT INTO Func1 (NFunc, Nome, CdPagam, NIBFun, NIB) VALUES ('005', 'Sem NIB', 3, '', '0001'), ('006', 'Sem conta', 3, '0003', '')")
@@ -159,7 +159,7 @@ Public Class SepaTests
     End Sub
 
     <Fact>
-    Public Sub J4_BancoPagamentoComBancoAgenciaEContaEscolhidosEVerificados()
+    Public Sub BancoPagamentoComBancoAgenciaEContaEscolhidosEVerificados()
         Abre()
         Carrega(dData)
         GetType(CheckBox).GetMethod("OnClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(oJanela.Cb_Disponibilidade, {EventArgs.Empty})
@@ -181,7 +181,7 @@ Public Class SepaTests
     End Sub
 
     <Fact>
-    Public Sub J5_ConfirmarInsereAlteraEApaga()
+    Public Sub ConfirmarInsereAlteraEApaga()
         Abre()
         Guarda(dData, "001", 100D)
         Guarda(dData, "002", 50D)
@@ -199,7 +199,7 @@ Public Class SepaTests
     End Sub
 
     <Fact>
-    Public Sub J6_CopiaParaOutraData()
+    Public Sub CopiaParaOutraData()
         Abre()
         Assert.Contains("Não é possível proceder à cópia!" & vbNewLine & "Deve carregar uma Preparação já existente.", ComDialogos(Sub() oJanela.Bt_Copia.PerformClick()))
         Guarda(dData, "001", 100D)
@@ -216,7 +216,7 @@ Public Class SepaTests
     End Sub
 
     <Fact>
-    Public Sub J7_GerarEscreveUmFicheiroPorContaCarimbaAsLinhasEMostraORelatorio()
+    Public Sub GerarEscreveUmFicheiroPorContaCarimbaAsLinhasEMostraORelatorio()
         Dim sPasta As String = IO.Path.Combine(oServidor.Pasta, "sepa")
         IO.Directory.CreateDirectory(sPasta)
         Abre()
@@ -260,7 +260,7 @@ Public Class SepaTests
     End Sub
 
     <Fact>
-    Public Sub J8_CancelarLimpaESairFecha()
+    Public Sub CancelarLimpaESairFecha()
         Abre()
         Carrega(dData)
         oJanela.Tb_Folder.Text = "/tmp\"
@@ -273,7 +273,7 @@ Public Class SepaTests
     End Sub
 
     <Fact>
-    Public Sub J9_ListaDeFuncionariosDevolveOEscolhido()
+    Public Sub ListaDeFuncionariosDevolveOEscolhido()
         Abre()
         Dim sCodigo As String = ""
         ComDialogos(Sub() sCodigo = New Cl_Listas().Funcionarios(), Escolhe(3))
